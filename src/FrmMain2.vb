@@ -1,0 +1,784 @@
+Imports System.Data
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+Imports System.Web
+Imports System.Security.Cryptography.SHA1
+Imports Microsoft.Win32
+
+Partial Public Class FrmMain2
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Runs the whole ranking pass on the UI thread. It prepares the browser, optionally dials, and
+    ''' fetches the keyword records. For each record it runs every engine whose flag is "yes", in a
+    ''' fixed order: Taiwan Yahoo, Google, MSN, Baidu, Hong Kong Yahoo. Each engine pages through
+    ''' results counting rank and posts page and rank back. Waits go through Delay and
+    ''' Application.DoEvents, so clicks and timers can run in the middle of a search.
+    ''' </summary>
+    Private Sub cmdRun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRun.Click
+        ' Loads a starting page in the shared web control before anything else. T1 holds the
+        ' parent form and is reassigned to it throughout so its status label can show progress.
+        web.Navigate("http://tw.yahoo.com/")
+        T1 = Me.ParentForm
+        T1.Timer9.Enabled = True
+        ' Hides the WebBrowser's script error dialogs, which would otherwise halt the run until
+        ' someone clicks them.
+        web.ScriptErrorsSuppressed = True
+
+        ' Auto-dial happens only when this registry value reads exactly "1". A missing value gives
+        ' Nothing, which never equals "1", so the dial is skipped.
+        Dim targetString As String = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "autolink", Nothing))
+        If targetString = "1" Then
+            '先自動連線!!
+            Call Dial2(LinkName.Text, ID.Text, PWD.Text.Trim)
+            Delay(3)
+        End If
+
+        ' Ends running iexplore.exe processes through DoCmd before the run starts; the same
+        ' command is sent twelve times in a row.
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+        DoCmd("taskkill /IM iexplore.exe")
+
+        ' Swaps the buttons so Run cannot be pressed again during the pass while Stop is
+        ' available.
+        cmdStop.Enabled = True
+        cmdRun.Enabled = False
+        Dim dialerIp As String
+        ' The admin parameter read from the registry is appended as is to every request to the
+        ' admin server: the list fetch here and every result post below.
+        Dim webadminpar As String = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "bribeRelSearchTOPweburl", Nothing))
+        GetHTML("http://rankadmin.example/webadmin/listkeydata3.php?admin=" & webadminpar)
+        Delay(3)
+        ' The list is read from the html control's text after the Delay(3) pause. The text is cut
+        ' at every "@" into one record per keyword, each carrying its fields as tags such as
+        ' <id>...</id> and <key>...</key>.
+        Dim targetString1 As String = CStr(html.Text)
+        Dim strArray() As String
+        strArray = targetString1.Split("@")
+
+        Dim searchYahoo As Boolean
+        Dim searchGoogle As Boolean
+
+        Dim cnt As Integer
+        Dim key1 As String
+        Dim key2 As String
+        Dim key3 As String
+        Dim urlname As String
+        Dim url As String
+        Dim searchyahooFlag As String
+        Dim searchgoogleFlag As String
+        Dim Xsearchmsn As String
+        Dim searchbaidu As String
+        Dim searchhkyahoo As String
+        Dim ypage As String
+        Dim osbnow As String
+        Dim gpage As String
+        Dim mpage As String
+        Dim bpage As String
+        Dim hkypage As String
+        Dim used As Integer
+
+        ' Every paging loop below also requires RunFlg to be True. If it is cleared elsewhere, the
+        ' current engine stops paging once the page in progress has been handled.
+        RunFlg = True
+        RunFlg = True
+        Dim cn As New OleDbConnection(SysDb)
+        Dim aff As Integer
+        ' aff is the result page being viewed, starting at 1, and off is the running rank. Both
+        ' are reset at the start of each engine, so they never carry over between engines or
+        ' keywords.
+        aff = 1
+        Dim off As Integer
+        off = 1
+        ' The log list is cleared once per run. Each step below appends a line and reselects the
+        ' last item so the newest entry stays in view.
+        Lst.Items.Clear()
+        For Each M In strArray
+            '----取出各欄位資料值存入變數 start----
+            key1 = strSplitStartEnd(M, "<id>", "</id>", False, -1)
+            key2 = strSplitStartEnd(M, "<key>", "</key>", False, -1)
+            key3 = strSplitStartEnd(M, "<key2>", "</key2>", False, -1)
+            urlname = strSplitStartEnd(M, "<urlname>", "</urlname>", False, -1)
+            url = strSplitStartEnd(M, "<url>", "</url>", False, -1)
+            searchyahooFlag = strSplitStartEnd(M, "<searchyahoo>", "</searchyahoo>", False, -1)
+            searchgoogleFlag = strSplitStartEnd(M, "<searchgoogle>", "</searchgoogle>", False, -1)
+            Xsearchmsn = strSplitStartEnd(M, "<searchmsn>", "</searchmsn>", False, -1)
+            searchbaidu = strSplitStartEnd(M, "<searchbaidu>", "</searchbaidu>", False, -1)
+            searchhkyahoo = strSplitStartEnd(M, "<searchhkyahoo>", "</searchhkyahoo>", False, -1)
+            ypage = strSplitStartEnd(M, "<ypage>", "</ypage>", False, -1)
+            gpage = strSplitStartEnd(M, "<gpage>", "</gpage>", False, -1)
+            mpage = strSplitStartEnd(M, "<mpage>", "</mpage>", False, -1)
+            bpage = strSplitStartEnd(M, "<bpage>", "</bpage>", False, -1)
+            hkypage = strSplitStartEnd(M, "<HKYpage>", "</HKYpage>", False, -1)
+
+            RunFlg = True
+            RunFlg = True
+            ' From here any runtime error jumps to ErrorHandler. That ends the whole run, skipping
+            ' the remaining engines and keywords, and still hangs up.
+            On Error GoTo ErrorHandler
+            ' The progress bar advances twice per record, here and again just before the Google
+            ' branch.
+            PBar.Value = PBar.Value + 1
+            Furl.Text = key2
+            Dim tabcol As New TabPage
+            Dim tb As New WebBrowser
+            ' TextBox1 holds a count of extra browser tabs; text CInt cannot convert raises an
+            ' error that lands in ErrorHandler. RemoveByKey removes only the first control with
+            ' that name per call, so the loop repeats it count times before resetting the count to
+            ' "0".
+            used = CInt(TextBox1.Text)
+            If used > 1 Then
+                For bypage = 1 To used
+                    TabControl2.Controls.RemoveByKey("Internet Exploner")
+                    TabControl2.Controls.RemoveByKey("Xpage")
+                Next
+                TextBox1.Text = "0"
+            End If
+
+            ' Detaches TabPage3 and the web control, then reinserts the page at index 0 with web
+            ' inside it. This keeps the browser that every engine drives in the first tab.
+            TabControl2.Controls.Remove(TabPage3)
+            TabControl2.Controls.Remove(web)
+            TabControl2.TabPages.Insert(0, TabPage3)
+            TabPage3.Controls.Add(web)
+            T1 = Me.ParentForm
+            ' Selecting the last item both before and after adding keeps the list scrolled to the
+            ' line just written.
+            Lst.SelectedIndex = Lst.Items.Count - 1
+            Lst.Items.Add(key2 & " " & urlname & " " & url)
+            T1.ToolStripStatusLabel1.Text = key2 & " " & urlname & " " & url
+            Lst.SelectedIndex = Lst.Items.Count - 1
+
+            '搜尋台灣Yahoo!!
+            If searchyahooFlag = "yes" Then
+                Lst.Items.Add("搜尋台灣Yahoo" & key2 & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣Yahoo" & key2 & " " & urlname & " " & url
+
+                Dim OSBAD As String
+                ' OSBAD, from the Advertisement registry value, picks the Yahoo page layout. When
+                ' it is 1, results are read from divs with Id "main" and "east" and a found rank
+                ' is only shown. Otherwise the first OL element is read and results are posted to
+                ' the admin server.
+                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                '清除瀏覽器所有TabPage!!
+                TabControl2.Controls.RemoveByKey("Internet Exploner")
+                TabControl2.Controls.RemoveByKey("Xpage")
+                Application.DoEvents()
+                ' The search goes ahead only when this first call returns 0; any other value skips
+                ' Taiwan Yahoo for this keyword with nothing shown or posted. When OSBAD is not 1
+                ' the call is repeated. cnt keeps that return until the first SearchURL_Yahoo call
+                ' overwrites it.
+                If GoSearch_Yahoo(key2.Trim) = 0 Then
+                    ' Every engine branch reuses searchYahoo as its "found" flag and searchGoogle
+                    ' as its "next page was clicked" flag. Each branch sets both before reading
+                    ' them.
+                    searchYahoo = False
+                    If searchYahoo = False Then
+                        If OSBAD = 1 Then
+                        Else
+                            cnt = GoSearch_Yahoo(key2.Trim)
+                        End If
+                        aff = 1
+                        off = 0
+                        ' Each pass handles one result page: wait, scan for the client URL, then
+                        ' stop on a match or click through to the next page. The loop ends on a
+                        ' match, at the page cap, when no next link exists, or when RunFlg turns
+                        ' False.
+                        Do While searchYahoo = False And RunFlg = True
+                            Delay(2)
+                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            ' Waits up to 20 seconds for the page to finish loading, timed from a
+                            ' stamp taken after the first Delay(2). The stamp is kept as formatted
+                            ' text and parsed back by DateDiff. Past 20 seconds it jumps to
+                            ' ErrorHandler, ending the run with nothing posted for this engine.
+                            Do While web.ReadyState <> WebBrowserReadyState.Complete
+                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                    Application.DoEvents()
+                                    Continue Do
+                                End If
+                                GoTo ErrorHandler
+                            Loop
+                            Delay(2)
+                            searchGoogle = False
+                            Dim divoll As String
+                            If OSBAD = 1 Then
+                                divoll = "div"
+                            Else
+                                divoll = "OL"
+                            End If
+                            ' In OL mode only the first OL is scanned, then Exit For. A page with
+                            ' no OL element leaves off unchanged for that page.
+                            For Each elem As HtmlElement In web.Document.GetElementsByTagName(divoll)
+                                If OSBAD = 1 Then
+                                    If elem.Id = "main" Then
+                                        cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
+                                        If cnt <= 0 Then
+                                            off = off + 10
+                                        Else
+                                            searchYahoo = True
+                                            off = off + cnt
+                                        End If
+                                    End If
+                                    If elem.Id = "east" Then
+                                        cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
+                                        If cnt <= 0 Then
+                                            off = off + 10
+                                        Else
+                                            searchYahoo = True
+                                            off = off + cnt
+                                        End If
+                                    End If
+                                Else
+                                    cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
+                                    If cnt <= 0 Then
+                                        off = off + 10
+                                    Else
+                                        searchYahoo = True
+                                        ' Worked example in OL mode: a miss on page 1 makes off
+                                        ' 10, and the next-page click makes aff 2. A hit at
+                                        ' position 3 then makes off 13, reported as page 2, rank
+                                        ' 13.
+                                        off = off + cnt
+                                    End If
+                                    Exit For
+                                End If
+                            Next
+                            ' An empty ypage field defaults to 10 pages; a non-numeric one makes
+                            ' CDbl below fail into ErrorHandler.
+                            If ypage = "" Then
+                                ypage = 10
+                            End If
+                            '找第X頁數!!!!
+
+                            If searchYahoo = False Then
+                                ' aff is the page being viewed, so with ypage 10 a tenth page
+                                ' without a match ends with the out-of-range message instead of
+                                ' another click.
+                                If aff < CDbl(ypage) Then
+                                    For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
+                                        ' The next-page link is found by its text, in either the
+                                        ' escaped or the literal form of the label, and only the
+                                        ' first such link is used. After clicking it, the first
+                                        ' anchor nested inside it, if any, is clicked too.
+                                        If InStr(elem.OuterText, "下一頁 &gt;") > 0 Or InStr(elem.OuterText, "下一頁 >") > 0 Then
+                                            elem.InvokeMember("click")
+                                            aff = aff + 1
+                                            searchGoogle = True
+                                            For Each elem1 As HtmlElement In elem.GetElementsByTagName("a")
+                                                elem1.InvokeMember("click")
+                                                Exit For
+                                            Next
+                                            Application.DoEvents()
+                                            Exit For
+                                        End If
+                                    Next
+                                    ' Without a next-page link the engine stops here with a "no
+                                    ' data" line. In OL mode a zero page and zero rank are then
+                                    ' posted.
+                                    If searchGoogle = False Then
+                                        T1 = Me.ParentForm
+                                        T1.ToolStripStatusLabel1.Text = "台灣Yahoo 沒有搜尋到相關資料"
+                                        Lst.Items.Add("台灣Yahoo 沒有搜尋到相關資料" & " 1")
+                                        GC.Collect()
+                                        Exit Do
+                                    End If
+                                Else
+                                    T1 = Me.ParentForm
+                                    T1.ToolStripStatusLabel1.Text = "台灣Yahoo 頁數範圍內找不到資料!!"
+                                    Lst.Items.Add("台灣Yahoo 頁數範圍內找不到資料!! ")
+                                    GC.Collect()
+                                    Exit Do
+                                End If
+                                Application.DoEvents()
+                            End If
+                        Loop
+                    End If
+                    ' In div mode a found rank is only shown and nothing is posted. In OL mode a
+                    ' match posts aff and off for this record id, and a miss posts 0 and 0 in the
+                    ' Y_ fields.
+                    If OSBAD = 1 Then
+                        If searchYahoo = True Then
+                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off
+                            Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off)
+                            GC.Collect()
+                        End If
+                    Else
+                        If searchYahoo = True Then
+                            T1 = Me.ParentForm
+                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off
+                            Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off)
+                            GC.Collect()
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&Y_NPage=" & aff & "&Y_NSort=" & off)
+                        Else
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&Y_NPage=0&Y_NSort=0")
+                        End If
+                    End If
+                End If
+            End If
+            PBar.Value = PBar.Value + 1
+            '搜尋台灣Google!!
+            If searchgoogleFlag = "yes" Then
+                Lst.Items.Add("搜尋台灣Google" & key2 & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣Google" & key2 & " " & urlname & " " & url
+                Dim OSBAD As String
+                ' OSBAD is read again from the registry for each engine, so a change made during
+                ' the run takes effect at the next engine.
+                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                '清除瀏覽器所有TabPage!!
+                TabControl2.Controls.RemoveByKey("Internet Exploner")
+                TabControl2.Controls.RemoveByKey("Xpage")
+
+                ' used still holds the count read at the start of the record; only TextBox1 was
+                ' reset. So this cleanup loop runs again in each later engine branch that contains
+                ' it for the same record.
+                If used > 1 Then
+                    For bypage = 1 To used
+                        TabControl2.Controls.RemoveByKey("Internet Exploner")
+                        TabControl2.Controls.RemoveByKey("Xpage")
+                    Next
+                    TextBox1.Text = "0"
+                End If
+
+                ' Google receives both key2 and key3. As with Yahoo, it runs only when this first
+                ' call returns 0, and when OSBAD is not 1 the call is repeated and its return
+                ' ignored.
+                If GoSearch_Google(key2, key3) = 0 Then
+                    searchYahoo = False
+                    If searchYahoo = False Then
+
+                        If OSBAD = 1 Then
+                        Else
+                            GoSearch_Google(key2, key3)
+                        End If
+
+
+                        aff = 1
+                        off = 0
+                        Do While searchYahoo = False And RunFlg = True
+                            Delay(2)
+                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            Do While web.ReadyState <> WebBrowserReadyState.Complete
+                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                    Application.DoEvents()
+                                    Continue Do
+                                End If
+                                GoTo ErrorHandler
+                            Loop
+                            Delay(2)
+                            ' SearchURL_Google scans every anchor on the page for the stripped
+                            ' URL; a positive return is the position on this page.
+                            cnt = SearchURL_Google(web.Document.GetElementsByTagName("a"), Replace(url.Trim, "http://", ""))
+
+                            '找第X頁數!!!!
+                            If gpage = "" Then
+                                gpage = 10
+                            End If
+                            ' Example: hits nowhere on pages 1 and 2, then position 4 on page 3,
+                            ' give off = 10 + 10 + 4 = 24 with aff 3.
+                            If cnt > 0 Then
+                                searchYahoo = True
+                                off = off + cnt
+                            End If
+                            searchGoogle = False
+                            If searchYahoo = False Then
+                                off = off + 10
+
+                                If aff < CDbl(gpage) Then
+                                    For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
+                                        ' The first anchor whose outer text contains the next-page
+                                        ' label is used, and aff is raised before the click.
+                                        If InStr(elem.OuterText, "下一頁") > 0 Then
+                                            aff = aff + 1
+                                            searchGoogle = True
+                                            elem.InvokeMember("click")
+                                            Application.DoEvents()
+                                            Exit For
+                                        End If
+                                    Next
+                                    If searchGoogle = False Then
+                                        T1 = Me.ParentForm
+                                        T1.ToolStripStatusLabel1.Text = "台灣Google 沒有搜尋到相關資"
+                                        Lst.Items.Add("台灣Google 沒有搜尋到相關資料")
+                                        GC.Collect()
+                                        Exit Do
+                                    End If
+                                Else
+                                    T1 = Me.ParentForm
+                                    T1.ToolStripStatusLabel1.Text = "台灣Google 頁數範圍內找不到資料!!"
+                                    Lst.Items.Add("台灣Google 頁數範圍內找不到資料!!")
+                                    GC.Collect()
+                                    Exit Do
+                                End If
+                            End If
+                        Loop
+                    End If
+
+
+                    ' With OSBAD 1 a Google result is neither shown nor posted. Otherwise found
+                    ' values or zeros are posted in the G_ fields.
+                    If OSBAD = 1 Then
+                        If searchYahoo = True Then
+                            GC.Collect()
+                        End If
+                    Else
+                        If searchYahoo = True Then
+                            T1 = Me.ParentForm
+                            T1.ToolStripStatusLabel1.Text = "Google 最新頁次:" & aff & "  排名:" & off
+                            Lst.Items.Add("Google 最新頁次:" & aff & "  排名:" & off)
+                            GC.Collect()
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&G_NPage=" & aff & "&G_NSort=" & off)
+                        Else
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&G_NPage=0&G_NSort=0")
+
+                        End If
+                    End If
+                End If
+            End If
+            '搜尋台灣MSN!!
+            If Xsearchmsn = "yes" Then
+                Lst.Items.Add("搜尋台灣MSN" & key2 & " " & urlname & " " & url)
+                Dim OSBAD As String
+                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣MSN" & key2 & " " & urlname & " " & url
+                If used > 1 Then
+                    For bypage = 1 To used
+                        TabControl2.Controls.RemoveByKey("Internet Exploner")
+                        TabControl2.Controls.RemoveByKey("Xpage")
+                    Next
+                    TextBox1.Text = "0"
+                End If
+                TabControl2.Controls.RemoveByKey("Internet Exploner")
+                TabControl2.Controls.RemoveByKey("Xpage")
+                ' MSN's first call is always repeated before paging, without the OSBAD check that
+                ' the Yahoo and Google branches make.
+                If GoSearch_msn(key2) = 0 Then
+                    searchYahoo = False
+                    If searchYahoo = False Then
+                        GoSearch_msn(key2)
+                        aff = 1
+                        off = 0
+                        Do While searchYahoo = False And RunFlg = True
+                            Delay(2)
+                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            Do While web.ReadyState <> WebBrowserReadyState.Complete
+                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                    Application.DoEvents()
+                                    Continue Do
+                                End If
+                                GoTo ErrorHandler
+                            Loop
+                            Delay(2)
+                            ' SearchURL_msn scans all anchors just as Google's does, and the
+                            ' position it returns is added to off the same way.
+                            cnt = SearchURL_msn(web.Document.GetElementsByTagName("a"), Replace(url.Trim, "http://", ""))
+                            If cnt > 0 Then
+                                searchYahoo = True
+                                off = off + cnt
+                            End If
+                            searchGoogle = False
+                            If searchYahoo = False Then
+                                off = off + 10
+
+                                ' The page cap comes straight from mpage, and CDbl raises an error
+                                ' into ErrorHandler if it cannot convert the text.
+                                If aff < CDbl(mpage) Then
+                                    For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
+                                        ' Unlike the other engines, MSN matches the next-page link
+                                        ' on InnerText instead of OuterText.
+                                        If InStr(elem.InnerText, "下一頁") > 0 Then
+                                            aff = aff + 1
+                                            searchGoogle = True
+                                            elem.InvokeMember("click")
+                                            Application.DoEvents()
+                                            Exit For
+                                        End If
+                                    Next
+                                    If searchGoogle = False Then
+                                        Lst.Items.Add("MSN 沒有搜尋到相關資料")
+                                        GC.Collect()
+                                        Exit Do
+                                    End If
+                                Else
+                                    Lst.Items.Add("MSN 頁數範圍內找不到資料!!")
+                                    GC.Collect()
+                                    Exit Do
+                                End If
+                            End If
+                        Loop
+                    End If
+                    ' MSN results are shown and posted only when OSBAD is not 1, with found values
+                    ' or zeros in the M_ fields. With OSBAD 1 nothing is shown or posted.
+                    If OSBAD = 1 Then
+                    Else
+                        If searchYahoo = True Then
+                            Lst.Items.Add("MSN 最新頁次:" & aff & "  排名:" & off)
+                            GC.Collect()
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&M_NPage=" & aff & "&M_NSort=" & off)
+                        Else
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&M_NPage=0&M_NSort=0")
+                        End If
+                    End If
+                End If
+
+
+            End If
+            '搜尋台灣百度!!
+            If searchbaidu = "yes" Then
+                Lst.Items.Add("搜尋台灣百度" & key2 & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣百度" & key2 & " " & urlname & " " & url
+                '清除瀏覽器所有TabPage!!
+                TabControl2.Controls.RemoveByKey("Internet Exploner")
+                TabControl2.Controls.RemoveByKey("Xpage")
+                If used > 1 Then
+                    For bypage = 1 To used
+                        TabControl2.Controls.RemoveByKey("Internet Exploner")
+                        TabControl2.Controls.RemoveByKey("Xpage")
+                    Next
+                    TextBox1.Text = "0"
+                End If
+                ' Baidu never reads OSBAD, so whenever its first call returns 0 a result is always
+                ' posted. Its first call is repeated before paging, as MSN's is.
+                If GoSearch_baidu(key2) = 0 Then
+                    searchYahoo = False
+                    If searchYahoo = False Then
+                        GoSearch_baidu(key2)
+                        aff = 1
+                        off = 0
+                        Do While searchYahoo = False And RunFlg = True
+                            Delay(2)
+                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            Do While web.ReadyState <> WebBrowserReadyState.Complete
+                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                    Application.DoEvents()
+                                    Continue Do
+                                End If
+                                GoTo ErrorHandler
+                            Loop
+                            Delay(2)
+                            ' SearchURL_baidu scans all anchors for the stripped URL; a miss adds
+                            ' 10 to off and a hit adds its position.
+                            cnt = SearchURL_baidu(web.Document.GetElementsByTagName("a"), Replace(url.Trim, "http://", ""))
+                            If cnt > 0 Then
+                                searchYahoo = True
+                                off = off + cnt
+                            End If
+                            searchGoogle = False
+                            If searchYahoo = False Then
+                                off = off + 10
+
+                                ' The Baidu page cap comes from bpage, converted with CDbl on
+                                ' every pass.
+                                If aff < CDbl(bpage) Then
+                                    For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
+                                        If InStr(elem.OuterText, "下一頁") > 0 Then
+                                            aff = aff + 1
+                                            searchGoogle = True
+                                            elem.InvokeMember("click")
+                                            Application.DoEvents()
+                                            Exit For
+                                        End If
+                                    Next
+                                    If searchGoogle = False Then
+                                        Lst.Items.Add("台灣百度沒有搜尋到相關資料")
+                                        GC.Collect()
+                                        Exit Do
+                                    End If
+                                Else
+                                    Lst.Items.Add("台灣百度頁數範圍內找不到資料!!")
+                                    GC.Collect()
+                                    Exit Do
+                                End If
+                                Application.DoEvents()
+                            End If
+                        Loop
+                    End If
+                    ' On a match 4 is subtracted from off before reporting, so a miss on page 1
+                    ' and a hit at position 7 on page 2 give 10 + 7 - 4 = 13. A miss posts zeros
+                    ' in the B_ fields.
+                    If searchYahoo = True Then
+                        off = off - 4
+                        Lst.Items.Add("台灣百度" & "最新頁次:" & aff & "  排名:" & off)
+                        GC.Collect()
+                        GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&B_NPage=" & aff & "&B_NSort=" & off)
+                    Else
+                        GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&B_NPage=0&B_NSort=0")
+                    End If
+                End If
+            End If
+            '搜尋香港Yahoo!!
+            If searchhkyahoo = "yes" Then
+                Lst.Items.Add("搜尋香港Yahoo" & key2 & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋香港Yahoo" & key2 & " " & urlname & " " & url
+
+                Dim OSBAD As String
+                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                '清除瀏覽器所有TabPage!!
+                TabControl2.Controls.RemoveByKey("Internet Exploner")
+                TabControl2.Controls.RemoveByKey("Xpage")
+                Application.DoEvents()
+                ' Hong Kong Yahoo follows the same steps as Taiwan Yahoo, including the OSBAD
+                ' layout choice, using GoSearch_HKYahoo and SearchURL_HKYahoo. Its
+                ' SearchURL_HKYahoo call takes no record id.
+                If GoSearch_HKYahoo(key2.Trim) = 0 Then
+                    searchYahoo = False
+                    If searchYahoo = False Then
+                        If OSBAD = 1 Then
+                        Else
+                            cnt = GoSearch_HKYahoo(key2.Trim)
+                        End If
+
+                        aff = 1
+                        off = 0
+                        Do While searchYahoo = False And RunFlg = True
+                            Delay(2)
+                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            Do While web.ReadyState <> WebBrowserReadyState.Complete
+                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                    Application.DoEvents()
+                                    Continue Do
+                                End If
+                                GoTo ErrorHandler
+                            Loop
+                            Delay(2)
+                            searchGoogle = False
+                            Dim divoll As String
+                            If OSBAD = 1 Then
+                                divoll = "div"
+                            Else
+                                divoll = "OL"
+                            End If
+                            For Each elem As HtmlElement In web.Document.GetElementsByTagName(divoll)
+                                If OSBAD = 1 Then
+                                    If elem.Id = "main" Then
+                                        ' As in the Taiwan branch, each scanned element adds 10 to
+                                        ' off on a miss or its returned position on a hit.
+                                        cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
+                                        If cnt <= 0 Then
+                                            off = off + 10
+                                        Else
+                                            searchYahoo = True
+                                            off = off + cnt
+                                        End If
+                                    End If
+                                    If elem.Id = "east" Then
+                                        cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
+                                        If cnt <= 0 Then
+                                            off = off + 10
+                                        Else
+                                            searchYahoo = True
+                                            off = off + cnt
+                                        End If
+                                    End If
+                                Else
+                                    cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
+                                    If cnt <= 0 Then
+                                        off = off + 10
+                                    Else
+                                        searchYahoo = True
+                                        off = off + cnt
+                                    End If
+                                    Exit For
+                                End If
+                            Next
+                            ' The page cap in this branch is read from ypage, the same field the
+                            ' Taiwan Yahoo branch uses, and defaults to 10 when empty.
+                            If ypage = "" Then
+                                ypage = 10
+                            End If
+                            '找第X頁數!!!!
+
+                            If searchYahoo = False Then
+                                If aff < CDbl(ypage) Then
+                                    For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
+                                        ' The next-page link is matched on the same two label
+                                        ' forms as the Taiwan branch, and any anchor nested in it
+                                        ' is clicked as well.
+                                        If InStr(elem.OuterText, "下一頁 &gt;") > 0 Or InStr(elem.OuterText, "下一頁 >") > 0 Then
+                                            elem.InvokeMember("click")
+                                            aff = aff + 1
+                                            searchGoogle = True
+                                            For Each elem1 As HtmlElement In elem.GetElementsByTagName("a")
+                                                elem1.InvokeMember("click")
+                                                Exit For
+                                            Next
+                                            Application.DoEvents()
+                                            Exit For
+                                        End If
+                                    Next
+                                    If searchGoogle = False Then
+                                        T1 = Me.ParentForm
+                                        T1.ToolStripStatusLabel1.Text = "香港Yahoo 沒有搜尋到相關資料"
+                                        Lst.Items.Add("香港Yahoo 沒有搜尋到相關資料" & " 1")
+                                        GC.Collect()
+                                        Exit Do
+                                    End If
+                                Else
+                                    T1 = Me.ParentForm
+                                    T1.ToolStripStatusLabel1.Text = "香港Yahoo 頁數範圍內找不到資料!!"
+                                    Lst.Items.Add("香港Yahoo 頁數範圍內找不到資料!! ")
+                                    GC.Collect()
+                                    Exit Do
+                                End If
+                                Application.DoEvents()
+                            End If
+                        Loop
+                    End If
+                    If OSBAD = 1 Then
+                        If searchYahoo = True Then
+                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & aff & "  排名:" & off
+                            Lst.Items.Add("香港Yahoo 最新頁次:" & aff & "  排名:" & off)
+                            GC.Collect()
+                        End If
+                    Else
+                        ' In OL mode a match posts aff and off in the HKY_ fields and a miss posts
+                        ' zeros. In div mode a found rank is only shown.
+                        If searchYahoo = True Then
+                            T1 = Me.ParentForm
+                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & aff & "  排名:" & off
+                            Lst.Items.Add("香港Yahoo 最新頁次:" & aff & "  排名:" & off)
+                            GC.Collect()
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&HKY_NPage=" & aff & "&HKY_NSort=" & off)
+                        Else
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&HKY_NPage=0&HKY_NSort=0")
+                        End If
+                    End If
+                End If
+            End If
+        Next
+
+        ' Reached only when every record has been processed without a runtime error or page-load
+        ' timeout.
+        T1 = Me.ParentForm
+        T1.ToolStripStatusLabel1.Text = "有關鍵字已經全部搜尋完成!!"
+        Lst.Items.Add("有關鍵字已經全部搜尋完成!!")
+        GC.Collect()
+        Lst.SelectedIndex = Lst.Items.Count - 1
+
+' Reached three ways: by falling through after the completion message, by any runtime error once
+' On Error is set, and by a page-load timeout. In every case the code below hangs up with the same
+' connection name and credentials used for dialing and closes cn, and the method then ends.
+ErrorHandler:
+
+        dialerIp = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "NOIP", Nothing))
+        targetString1 = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "CHECKS", Nothing))
+
+        '執行結束後自動斷線!!
+        Call Dial(LinkName.Text, ID.Text, PWD.Text.Trim)
+        Application.DoEvents()
+        cn.Close()
+
+
+    End Sub
+
+
+End Class
