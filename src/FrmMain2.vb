@@ -202,7 +202,7 @@ Partial Public Class FrmMain2
                             ' text and parsed back by DateDiff. Past 20 seconds it jumps to
                             ' ErrorHandler, ending the run with nothing posted for this engine.
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -368,7 +368,7 @@ Partial Public Class FrmMain2
                             Delay(2)
                             osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -471,7 +471,7 @@ Partial Public Class FrmMain2
                             Delay(2)
                             osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -558,7 +558,7 @@ Partial Public Class FrmMain2
                             Delay(2)
                             osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -643,7 +643,7 @@ Partial Public Class FrmMain2
                             Delay(2)
                             osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, osbnow, Format(Now, "yyyy/MM/dd HH:mm:ss")) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -781,4 +781,77 @@ ErrorHandler:
     End Sub
 
 
+    ' Stop: the engine that is paging stops after the page in hand.
+    Private Sub cmdStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStop.Click
+        RunFlg = False
+    End Sub
+
+    ' Fetches a page of the admin server as UTF-8 into html, where the keyword list is read from.
+    Private Sub GetHTML(ByVal url As String)
+        Using client As New System.Net.WebClient
+            client.Encoding = System.Text.Encoding.UTF8
+            html.Text = client.DownloadString(url)
+        End Using
+    End Sub
+
+    ' Each GoSearch_ sends web to the engine's result page for the keyword and returns 0; a blank
+    ' keyword returns 1, and the engine is skipped.
+    Private Function GoSearch(ByVal address As String, ByVal key As String) As Integer
+        If key.Trim = "" Then Return 1
+        web.Navigate(address & HttpUtility.UrlEncode(key.Trim))
+        Return 0
+    End Function
+
+    Private Function GoSearch_Yahoo(ByVal key As String) As Integer
+        Return GoSearch("http://tw.search.yahoo.com/search?p=", key)
+    End Function
+
+    Private Function GoSearch_HKYahoo(ByVal key As String) As Integer
+        Return GoSearch("http://hk.search.yahoo.com/search?p=", key)
+    End Function
+
+    Private Function GoSearch_Google(ByVal key As String, ByVal key2 As String) As Integer
+        If key.Trim = "" Then Return 1
+        Return GoSearch("http://www.google.com.tw/search?q=", key & " " & key2)
+    End Function
+
+    Private Function GoSearch_msn(ByVal key As String) As Integer
+        Return GoSearch("http://search.msn.com.tw/results.aspx?q=", key)
+    End Function
+
+    Private Function GoSearch_baidu(ByVal key As String) As Integer
+        Return GoSearch("http://www.baidu.com/s?wd=", key)
+    End Function
+
+    ' The position, from 1, of the first LI item in elem whose link holds url; 0 on a miss.
+    Private Function SearchURL_Yahoo(ByVal elem As HtmlElement, ByVal url As String, ByVal urlname As String, ByVal id As String) As Integer
+        Dim n As Integer = 0
+        For Each item As HtmlElement In elem.GetElementsByTagName("li")
+            n = n + 1
+            If SearchURL_Google(item.GetElementsByTagName("a"), url) > 0 Then Return n
+        Next
+        Return 0
+    End Function
+
+    Private Function SearchURL_HKYahoo(ByVal elem As HtmlElement, ByVal url As String, ByVal urlname As String) As Integer
+        Return SearchURL_Yahoo(elem, url, urlname, "")
+    End Function
+
+    ' The position, from 1, of the first anchor whose href holds url; 0 on a miss.
+    Private Function SearchURL_Google(ByVal anchors As IEnumerable, ByVal url As String) As Integer
+        Dim n As Integer = 0
+        For Each a As HtmlElement In anchors
+            n = n + 1
+            If InStr(a.GetAttribute("href"), url) > 0 Then Return n
+        Next
+        Return 0
+    End Function
+
+    Private Function SearchURL_msn(ByVal anchors As IEnumerable, ByVal url As String) As Integer
+        Return SearchURL_Google(anchors, url)
+    End Function
+
+    Private Function SearchURL_baidu(ByVal anchors As IEnumerable, ByVal url As String) As Integer
+        Return SearchURL_Google(anchors, url)
+    End Function
 End Class
