@@ -1,7 +1,7 @@
 ' Stand-in for the IE browser control, compiled into the program only off Windows, where
 ' System.Windows.Forms.WebBrowser has no engine. It loads a page through WebClient (so http_proxy
 ' applies), parses it with HtmlAgilityPack, and lets the program read and click its elements. It
-' runs no script and draws only the page's address.
+' runs no script and draws no page.
 Imports HtmlAgilityPack
 
 Public Class WebBrowser
@@ -13,7 +13,6 @@ Public Class WebBrowser
     Public Url As Uri
 
     Public Sub Navigate(ByVal urlString As String)
-        ReadyState = WebBrowserReadyState.Loading
         Url = New Uri(urlString)
         Dim page As String
         Try
@@ -22,19 +21,12 @@ Public Class WebBrowser
                 page = client.DownloadString(Url)
             End Using
         Catch ex As Net.WebException
-            page = "<html><body><h1>無法顯示網頁</h1><p>" & Net.WebUtility.HtmlEncode(ex.Message) & "</p></body></html>"
+            page = "<html><body>無法顯示網頁: " & ex.Message & "</body></html>"
         End Try
         Dim doc As New HtmlAgilityPack.HtmlDocument
         doc.LoadHtml(page)
         Document = New HtmlElement(Me, doc.DocumentNode)
-        Text = urlString
         ReadyState = WebBrowserReadyState.Complete
-        Invalidate()
-    End Sub
-
-    ' Shows the address of the page in hand.
-    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        e.Graphics.DrawString(Text, Font, Brushes.Black, ClientRectangle)
     End Sub
 End Class
 
