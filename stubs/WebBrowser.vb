@@ -10,7 +10,7 @@ Public Class WebBrowser
     Public ScriptErrorsSuppressed As Boolean
     Public ReadyState As WebBrowserReadyState = WebBrowserReadyState.Uninitialized
     Public Document As HtmlElement
-    Public Url As Uri
+    Friend Url As Uri
 
     Public Sub Navigate(ByVal urlString As String)
         Url = New Uri(urlString)

@@ -61,7 +61,7 @@ Public Class PassTests
 
     <Fact>
     Public Sub Pass_WithNoEngineFlagged_ListsEachRecordThenFinishesAndHangsUp()
-        Dim lines() As String = Pass(Record("") & "@" & Record("", "婚禮"))
+        Dim lines() As String = Pass(Record("") & vbLf & Record("", "婚禮"))
         Assert.Equal({"台北 花店 芙蘿拉花藝 http://www.flora-taipei.example/", "婚禮 芙蘿拉花藝 http://www.flora-taipei.example/", "有關鍵字已經全部搜尋完成!!"}, lines)
         Assert.Equal(12, Asked.Count(Function(l) l = "taskkill /IM iexplore.exe"))
         Assert.Equal({"rasdial /disconnect"}, Asked.Where(Function(l) l.StartsWith("rasdial")))
@@ -72,11 +72,11 @@ Public Class PassTests
     <Fact>
     Public Sub Pass_WithAutolink_DialsFirstAndHangsUpAfterAnError()
         Dim lines() As String = Pass(Record("<searchyahoo>yes</searchyahoo>"), autolink:="1", setup:=Sub(f)
-                                                                                                       f.LinkName.Text = "LINK"
-                                                                                                       f.ID.Text = "user"
-                                                                                                       f.PWD.Text = "secret "
-                                                                                                       f.TextBox1.Text = "x"
-                                                                                                   End Sub)
+            f.LinkName.Text = "LINK"
+            f.ID.Text = "user"
+            f.PWD.Text = "secret "
+            f.TextBox1.Text = "x"
+        End Sub)
         Assert.Empty(lines)
         Assert.Equal("rasdial LINK user secret", Asked.First)
         Assert.Equal("rasdial LINK /disconnect", Asked.Last)
@@ -121,14 +121,14 @@ Public Class PassTests
     <Fact>
     Public Sub Stop_DuringAPass_StopsTheEnginePaging()
         Dim lines() As String = Pass(Record("<searchyahoo>yes</searchyahoo>"), setup:=Sub(f)
-                                                                                          Dim clicker As New Timer With {.Interval = 100, .Enabled = True}
-                                                                                          AddHandler clicker.Tick, Sub()
-                                                                                                                       If f.Lst.Items.Cast(Of String).Any(Function(l) l.StartsWith("搜尋台灣Yahoo")) Then
-                                                                                                                           clicker.Stop()
-                                                                                                                           f.cmdStop.PerformClick()
-                                                                                                                       End If
-                                                                                                                   End Sub
-                                                                                      End Sub)
+            Dim clicker As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler clicker.Tick, Sub()
+                If f.Lst.Items.Cast(Of String).Any(Function(l) l.StartsWith("搜尋台灣Yahoo")) Then
+                    clicker.Stop()
+                    f.cmdStop.PerformClick()
+                End If
+            End Sub
+        End Sub)
         Assert.DoesNotContain(lines, Function(l) l.Contains("最新頁次"))
         Assert.Contains("<Y_NPage>0</Y_NPage><Y_NSort>0</Y_NSort>", StubServer.Records.Single)
     End Sub
