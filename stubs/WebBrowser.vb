@@ -76,7 +76,8 @@ Public Class HtmlElement
 
     ' "click" on a link sends the browser to its href.
     Public Function InvokeMember(ByVal methodName As String) As Object
-        If methodName = "click" AndAlso GetAttribute("href") <> "" Then Browser.Navigate(GetAttribute("href"))
+        Dim href As String = GetAttribute("href")
+        If methodName = "click" AndAlso href <> "" Then Browser.Navigate(href)
         Return Nothing
     End Function
 End Class

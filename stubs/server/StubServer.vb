@@ -9,7 +9,7 @@ Imports System.Web
 
 Public Module StubServer
     ' The keyword records, each field as <tag>value</tag>.
-    Public Records As New List(Of String)
+    Public ReadOnly Records As New List(Of String)
     ' The documents searched: url, title, text.
     Private Corpus As New List(Of String())
     Private Listener As HttpListener
@@ -25,7 +25,8 @@ Public Module StubServer
     ' Loads the files and, the first time, starts answering on the port.
     Public Sub Start(ByVal port As Integer, ByVal recordsFile As String, ByVal corpusFile As String)
         SyncLock Records
-            Records = IO.File.ReadAllLines(recordsFile).Where(Function(l) l.Trim <> "").ToList
+            Records.Clear()
+            Records.AddRange(IO.File.ReadAllLines(recordsFile).Where(Function(l) l.Trim <> ""))
         End SyncLock
         Corpus = IO.File.ReadAllLines(corpusFile).Where(Function(l) l.Trim <> "").Select(Function(l) l.Split(ControlChars.Tab)).ToList
         If Listener IsNot Nothing Then Return
