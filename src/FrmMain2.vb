@@ -65,6 +65,7 @@ Partial Public Class FrmMain2
         Dim targetString1 As String = CStr(html.Text)
         Dim strArray() As String
         strArray = targetString1.Split("@")
+        PBar.Maximum = strArray.Length * 2
 
         Dim searchYahoo As Boolean
         Dim searchGoogle As Boolean
@@ -231,9 +232,7 @@ Partial Public Class FrmMain2
                                     End If
                                     If elem.Id = "east" Then
                                         cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
-                                        If cnt <= 0 Then
-                                            off = off + 10
-                                        Else
+                                        If cnt > 0 Then
                                             searchYahoo = True
                                             off = off + cnt
                                         End If
@@ -489,8 +488,11 @@ Partial Public Class FrmMain2
                             If searchYahoo = False Then
                                 off = off + 10
 
-                                ' The page cap comes straight from mpage, and CDbl raises an error
-                                ' into ErrorHandler if it cannot convert the text.
+                                ' The page cap comes from mpage, 10 when empty, and CDbl raises an
+                                ' error into ErrorHandler if it cannot convert the text.
+                                If mpage = "" Then
+                                    mpage = 10
+                                End If
                                 If aff < CDbl(mpage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         ' Unlike the other engines, MSN matches the next-page link
@@ -576,8 +578,11 @@ Partial Public Class FrmMain2
                             If searchYahoo = False Then
                                 off = off + 10
 
-                                ' The Baidu page cap comes from bpage, converted with CDbl on
-                                ' every pass.
+                                ' The Baidu page cap comes from bpage, 10 when empty, converted
+                                ' with CDbl on every pass.
+                                If bpage = "" Then
+                                    bpage = 10
+                                End If
                                 If aff < CDbl(bpage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         If InStr(elem.OuterText, "下一頁") > 0 Then
@@ -660,8 +665,8 @@ Partial Public Class FrmMain2
                             For Each elem As HtmlElement In web.Document.GetElementsByTagName(divoll)
                                 If OSBAD = 1 Then
                                     If elem.Id = "main" Then
-                                        ' As in the Taiwan branch, each scanned element adds 10 to
-                                        ' off on a miss or its returned position on a hit.
+                                        ' As in the Taiwan branch, main adds 10 to off on a miss,
+                                        ' and main or east adds its returned position on a hit.
                                         cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
                                         If cnt <= 0 Then
                                             off = off + 10
@@ -672,9 +677,7 @@ Partial Public Class FrmMain2
                                     End If
                                     If elem.Id = "east" Then
                                         cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
-                                        If cnt <= 0 Then
-                                            off = off + 10
-                                        Else
+                                        If cnt > 0 Then
                                             searchYahoo = True
                                             off = off + cnt
                                         End If
@@ -690,15 +693,15 @@ Partial Public Class FrmMain2
                                     Exit For
                                 End If
                             Next
-                            ' The page cap in this branch is read from ypage, the same field the
-                            ' Taiwan Yahoo branch uses, and defaults to 10 when empty.
-                            If ypage = "" Then
-                                ypage = 10
+                            ' The page cap in this branch is read from hkypage and defaults to 10
+                            ' when empty.
+                            If hkypage = "" Then
+                                hkypage = 10
                             End If
                             '找第X頁數!!!!
 
                             If searchYahoo = False Then
-                                If aff < CDbl(ypage) Then
+                                If aff < CDbl(hkypage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         ' The next-page link is matched on the same two label
                                         ' forms as the Taiwan branch, and any anchor nested in it

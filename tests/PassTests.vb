@@ -16,9 +16,10 @@ Public Class PassTests
         Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & Port)
     End Sub
 
-    ' A keyword record as the admin server lists it, the client's URL standing 13th for 台北 花店.
+    ' A keyword record as the admin server lists it, the client's URL standing 13th for 台北 花店;
+    ' its page fields are empty, so each engine pages up to 10 pages.
     Private Shared Function Record(ByVal fields As String, Optional ByVal key As String = "台北 花店", Optional ByVal key2 As String = "") As String
-        Return "<id>7</id><key>" & key & "</key><key2>" & key2 & "</key2><urlname>芙蘿拉花藝</urlname><url>http://www.flora-taipei.example/</url><mpage>5</mpage><bpage>5</bpage>" & fields
+        Return "<id>7</id><key>" & key & "</key><key2>" & key2 & "</key2><urlname>芙蘿拉花藝</urlname><url>http://www.flora-taipei.example/</url>" & fields
     End Function
 
     ' Clicks Run on a new main window's FrmMain2 over the records given, with the registry values
@@ -59,10 +60,11 @@ Public Class PassTests
         End Using
     End Sub
 
+    ' 51 records: more steps than the progress bar's default range holds.
     <Fact>
     Public Sub Pass_WithNoEngineFlagged_ListsEachRecordThenFinishesAndHangsUp()
-        Dim lines() As String = Pass(Record("") & vbLf & Record("", "婚禮"))
-        Assert.Equal({"台北 花店 芙蘿拉花藝 http://www.flora-taipei.example/", "婚禮 芙蘿拉花藝 http://www.flora-taipei.example/", "有關鍵字已經全部搜尋完成!!"}, lines)
+        Dim lines() As String = Pass(Record("") & String.Concat(Enumerable.Repeat(vbLf & Record("", "婚禮"), 50)))
+        Assert.Equal({"台北 花店 芙蘿拉花藝 http://www.flora-taipei.example/"}.Concat(Enumerable.Repeat("婚禮 芙蘿拉花藝 http://www.flora-taipei.example/", 50)).Concat({"有關鍵字已經全部搜尋完成!!"}), lines)
         Assert.Equal(12, Asked.Count(Function(l) l = "taskkill /IM iexplore.exe"))
         Assert.Equal({"rasdial /disconnect"}, Asked.Where(Function(l) l.StartsWith("rasdial")))
     End Sub
