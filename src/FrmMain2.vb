@@ -27,8 +27,8 @@ Partial Public Class FrmMain2
 
         ' Auto-dial happens only when this registry value reads exactly "1". A missing value gives
         ' Nothing, which never equals "1", so the dial is skipped.
-        Dim targetString As String = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "autolink", Nothing))
-        If targetString = "1" Then
+        Dim autolink As String = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "autolink", Nothing))
+        If autolink = "1" Then
             '先自動連線!!
             Call Dial2(LinkName.Text, ID.Text, PWD.Text.Trim)
             Delay(3)
@@ -63,64 +63,64 @@ Partial Public Class FrmMain2
         ' at every "@" into one record per keyword, each carrying its fields as tags such as
         ' <id>...</id> and <key>...</key>.
         Dim targetString1 As String = CStr(html.Text)
-        Dim strArray() As String
-        strArray = targetString1.Split("@")
-        PBar.Maximum = strArray.Length * 2
+        Dim records() As String
+        records = targetString1.Split("@")
+        PBar.Maximum = records.Length * 2
 
-        Dim searchYahoo As Boolean
-        Dim searchGoogle As Boolean
+        Dim found As Boolean
+        Dim nextClicked As Boolean
 
         Dim cnt As Integer
-        Dim key1 As String
-        Dim key2 As String
-        Dim key3 As String
+        Dim recordId As String
+        Dim keyword As String
+        Dim keyword2 As String
         Dim urlname As String
         Dim url As String
-        Dim searchyahooFlag As String
-        Dim searchgoogleFlag As String
-        Dim Xsearchmsn As String
+        Dim searchyahoo As String
+        Dim searchgoogle As String
+        Dim searchmsn As String
         Dim searchbaidu As String
         Dim searchhkyahoo As String
         Dim ypage As String
-        Dim osbnow As String
+        Dim waitStart As String
         Dim gpage As String
         Dim mpage As String
         Dim bpage As String
         Dim hkypage As String
-        Dim used As Integer
+        Dim extraTabs As Integer
 
         ' Every paging loop below also requires RunFlg to be True. If it is cleared elsewhere, the
         ' current engine stops paging once the page in progress has been handled.
         RunFlg = True
         RunFlg = True
         Dim cn As New OleDbConnection(SysDb)
-        Dim aff As Integer
-        ' aff is the result page being viewed, starting at 1, and off is the running rank. Both
+        Dim page As Integer
+        ' page is the result page being viewed, starting at 1, and rank is the running rank. Both
         ' are reset at the start of each engine, so they never carry over between engines or
         ' keywords.
-        aff = 1
-        Dim off As Integer
-        off = 1
+        page = 1
+        Dim rank As Integer
+        rank = 1
         ' The log list is cleared once per run. Each step below appends a line and reselects the
         ' last item so the newest entry stays in view.
         Lst.Items.Clear()
-        For Each M In strArray
+        For Each record In records
             '----取出各欄位資料值存入變數 start----
-            key1 = strSplitStartEnd(M, "<id>", "</id>", False, -1)
-            key2 = strSplitStartEnd(M, "<key>", "</key>", False, -1)
-            key3 = strSplitStartEnd(M, "<key2>", "</key2>", False, -1)
-            urlname = strSplitStartEnd(M, "<urlname>", "</urlname>", False, -1)
-            url = strSplitStartEnd(M, "<url>", "</url>", False, -1)
-            searchyahooFlag = strSplitStartEnd(M, "<searchyahoo>", "</searchyahoo>", False, -1)
-            searchgoogleFlag = strSplitStartEnd(M, "<searchgoogle>", "</searchgoogle>", False, -1)
-            Xsearchmsn = strSplitStartEnd(M, "<searchmsn>", "</searchmsn>", False, -1)
-            searchbaidu = strSplitStartEnd(M, "<searchbaidu>", "</searchbaidu>", False, -1)
-            searchhkyahoo = strSplitStartEnd(M, "<searchhkyahoo>", "</searchhkyahoo>", False, -1)
-            ypage = strSplitStartEnd(M, "<ypage>", "</ypage>", False, -1)
-            gpage = strSplitStartEnd(M, "<gpage>", "</gpage>", False, -1)
-            mpage = strSplitStartEnd(M, "<mpage>", "</mpage>", False, -1)
-            bpage = strSplitStartEnd(M, "<bpage>", "</bpage>", False, -1)
-            hkypage = strSplitStartEnd(M, "<HKYpage>", "</HKYpage>", False, -1)
+            recordId = strSplitStartEnd(record, "<id>", "</id>", False, -1)
+            keyword = strSplitStartEnd(record, "<key>", "</key>", False, -1)
+            keyword2 = strSplitStartEnd(record, "<key2>", "</key2>", False, -1)
+            urlname = strSplitStartEnd(record, "<urlname>", "</urlname>", False, -1)
+            url = strSplitStartEnd(record, "<url>", "</url>", False, -1)
+            searchyahoo = strSplitStartEnd(record, "<searchyahoo>", "</searchyahoo>", False, -1)
+            searchgoogle = strSplitStartEnd(record, "<searchgoogle>", "</searchgoogle>", False, -1)
+            searchmsn = strSplitStartEnd(record, "<searchmsn>", "</searchmsn>", False, -1)
+            searchbaidu = strSplitStartEnd(record, "<searchbaidu>", "</searchbaidu>", False, -1)
+            searchhkyahoo = strSplitStartEnd(record, "<searchhkyahoo>", "</searchhkyahoo>", False, -1)
+            ypage = strSplitStartEnd(record, "<ypage>", "</ypage>", False, -1)
+            gpage = strSplitStartEnd(record, "<gpage>", "</gpage>", False, -1)
+            mpage = strSplitStartEnd(record, "<mpage>", "</mpage>", False, -1)
+            bpage = strSplitStartEnd(record, "<bpage>", "</bpage>", False, -1)
+            hkypage = strSplitStartEnd(record, "<HKYpage>", "</HKYpage>", False, -1)
 
             RunFlg = True
             RunFlg = True
@@ -130,16 +130,16 @@ Partial Public Class FrmMain2
             ' The progress bar advances twice per record, here and again just before the Google
             ' branch.
             PBar.Value = PBar.Value + 1
-            Furl.Text = key2
+            Furl.Text = keyword
             Dim tabcol As New TabPage
             Dim tb As New WebBrowser
             ' TextBox1 holds a count of extra browser tabs; text CInt cannot convert raises an
             ' error that lands in ErrorHandler. RemoveByKey removes only the first control with
             ' that name per call, so the loop repeats it count times before resetting the count to
             ' "0".
-            used = CInt(TextBox1.Text)
-            If used > 1 Then
-                For bypage = 1 To used
+            extraTabs = CInt(TextBox1.Text)
+            If extraTabs > 1 Then
+                For n = 1 To extraTabs
                     TabControl2.Controls.RemoveByKey("Internet Exploner")
                     TabControl2.Controls.RemoveByKey("Xpage")
                 Next
@@ -156,98 +156,97 @@ Partial Public Class FrmMain2
             ' Selecting the last item both before and after adding keeps the list scrolled to the
             ' line just written.
             Lst.SelectedIndex = Lst.Items.Count - 1
-            Lst.Items.Add(key2 & " " & urlname & " " & url)
-            T1.ToolStripStatusLabel1.Text = key2 & " " & urlname & " " & url
+            Lst.Items.Add(keyword & " " & urlname & " " & url)
+            T1.ToolStripStatusLabel1.Text = keyword & " " & urlname & " " & url
             Lst.SelectedIndex = Lst.Items.Count - 1
 
             '搜尋台灣Yahoo!!
-            If searchyahooFlag = "yes" Then
-                Lst.Items.Add("搜尋台灣Yahoo" & key2 & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣Yahoo" & key2 & " " & urlname & " " & url
+            If searchyahoo = "yes" Then
+                Lst.Items.Add("搜尋台灣Yahoo" & keyword & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣Yahoo" & keyword & " " & urlname & " " & url
 
-                Dim OSBAD As String
-                ' OSBAD, from the Advertisement registry value, picks the Yahoo page layout. When
-                ' it is 1, results are read from divs with Id "main" and "east" and a found rank
-                ' is only shown. Otherwise the first OL element is read and results are posted to
-                ' the admin server.
-                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                Dim advertisement As String
+                ' The Advertisement registry value picks the Yahoo page layout. When it is 1,
+                ' results are read from divs with Id "main" and "east" and a found rank is only
+                ' shown. Otherwise the first OL element is read and results are posted to the
+                ' admin server.
+                advertisement = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
                 '清除瀏覽器所有TabPage!!
                 TabControl2.Controls.RemoveByKey("Internet Exploner")
                 TabControl2.Controls.RemoveByKey("Xpage")
                 Application.DoEvents()
                 ' The search goes ahead only when this first call returns 0; any other value skips
-                ' Taiwan Yahoo for this keyword with nothing shown or posted. When OSBAD is not 1
-                ' the call is repeated. cnt keeps that return until the first SearchURL_Yahoo call
-                ' overwrites it.
-                If GoSearch_Yahoo(key2.Trim) = 0 Then
-                    ' Every engine branch reuses searchYahoo as its "found" flag and searchGoogle
-                    ' as its "next page was clicked" flag. Each branch sets both before reading
-                    ' them.
-                    searchYahoo = False
-                    If searchYahoo = False Then
-                        If OSBAD = 1 Then
+                ' Taiwan Yahoo for this keyword with nothing shown or posted. When advertisement is
+                ' not 1 the call is repeated. cnt keeps that return until the first SearchURL_Yahoo
+                ' call overwrites it.
+                If GoSearch_Yahoo(keyword.Trim) = 0 Then
+                    ' Every engine branch reuses found and nextClicked, and sets both before
+                    ' reading them.
+                    found = False
+                    If found = False Then
+                        If advertisement = 1 Then
                         Else
-                            cnt = GoSearch_Yahoo(key2.Trim)
+                            cnt = GoSearch_Yahoo(keyword.Trim)
                         End If
-                        aff = 1
-                        off = 0
+                        page = 1
+                        rank = 0
                         ' Each pass handles one result page: wait, scan for the client URL, then
                         ' stop on a match or click through to the next page. The loop ends on a
                         ' match, at the page cap, when no next link exists, or when RunFlg turns
                         ' False.
-                        Do While searchYahoo = False And RunFlg = True
+                        Do While found = False And RunFlg = True
                             Delay(2)
-                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            waitStart = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             ' Waits up to 20 seconds for the page to finish loading, timed from a
                             ' stamp taken after the first Delay(2). The stamp is kept as formatted
                             ' text and parsed back by DateDiff. Past 20 seconds it jumps to
                             ' ErrorHandler, ending the run with nothing posted for this engine.
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(waitStart), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
                                 GoTo ErrorHandler
                             Loop
                             Delay(2)
-                            searchGoogle = False
-                            Dim divoll As String
-                            If OSBAD = 1 Then
-                                divoll = "div"
+                            nextClicked = False
+                            Dim listTag As String
+                            If advertisement = 1 Then
+                                listTag = "div"
                             Else
-                                divoll = "OL"
+                                listTag = "OL"
                             End If
                             ' In OL mode only the first OL is scanned, then Exit For. A page with
-                            ' no OL element leaves off unchanged for that page.
-                            For Each elem As HtmlElement In web.Document.GetElementsByTagName(divoll)
-                                If OSBAD = 1 Then
+                            ' no OL element leaves rank unchanged for that page.
+                            For Each elem As HtmlElement In web.Document.GetElementsByTagName(listTag)
+                                If advertisement = 1 Then
                                     If elem.Id = "main" Then
-                                        cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
+                                        cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, recordId)
                                         If cnt <= 0 Then
-                                            off = off + 10
+                                            rank = rank + 10
                                         Else
-                                            searchYahoo = True
-                                            off = off + cnt
+                                            found = True
+                                            rank = rank + cnt
                                         End If
                                     End If
                                     If elem.Id = "east" Then
-                                        cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
+                                        cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, recordId)
                                         If cnt > 0 Then
-                                            searchYahoo = True
-                                            off = off + cnt
+                                            found = True
+                                            rank = rank + cnt
                                         End If
                                     End If
                                 Else
-                                    cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, key1)
+                                    cnt = SearchURL_Yahoo(elem, Replace(url.Trim, "http://", ""), urlname, recordId)
                                     If cnt <= 0 Then
-                                        off = off + 10
+                                        rank = rank + 10
                                     Else
-                                        searchYahoo = True
-                                        ' Worked example in OL mode: a miss on page 1 makes off
-                                        ' 10, and the next-page click makes aff 2. A hit at
-                                        ' position 3 then makes off 13, reported as page 2, rank
+                                        found = True
+                                        ' Worked example in OL mode: a miss on page 1 makes rank
+                                        ' 10, and the next-page click makes page 2. A hit at
+                                        ' position 3 then makes rank 13, reported as page 2, rank
                                         ' 13.
-                                        off = off + cnt
+                                        rank = rank + cnt
                                     End If
                                     Exit For
                                 End If
@@ -259,11 +258,11 @@ Partial Public Class FrmMain2
                             End If
                             '找第X頁數!!!!
 
-                            If searchYahoo = False Then
-                                ' aff is the page being viewed, so with ypage 10 a tenth page
+                            If found = False Then
+                                ' page is the page being viewed, so with ypage 10 a tenth page
                                 ' without a match ends with the out-of-range message instead of
                                 ' another click.
-                                If aff < CDbl(ypage) Then
+                                If page < CDbl(ypage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         ' The next-page link is found by its text, in either the
                                         ' escaped or the literal form of the label, and only the
@@ -271,8 +270,8 @@ Partial Public Class FrmMain2
                                         ' anchor nested inside it, if any, is clicked too.
                                         If InStr(elem.OuterText, "下一頁 &gt;") > 0 Or InStr(elem.OuterText, "下一頁 >") > 0 Then
                                             elem.InvokeMember("click")
-                                            aff = aff + 1
-                                            searchGoogle = True
+                                            page = page + 1
+                                            nextClicked = True
                                             For Each elem1 As HtmlElement In elem.GetElementsByTagName("a")
                                                 elem1.InvokeMember("click")
                                                 Exit For
@@ -284,7 +283,7 @@ Partial Public Class FrmMain2
                                     ' Without a next-page link the engine stops here with a "no
                                     ' data" line. In OL mode a zero page and zero rank are then
                                     ' posted.
-                                    If searchGoogle = False Then
+                                    If nextClicked = False Then
                                         T1 = Me.ParentForm
                                         T1.ToolStripStatusLabel1.Text = "台灣Yahoo 沒有搜尋到相關資料"
                                         Lst.Items.Add("台灣Yahoo 沒有搜尋到相關資料" & " 1")
@@ -303,71 +302,71 @@ Partial Public Class FrmMain2
                         Loop
                     End If
                     ' In div mode a found rank is only shown and nothing is posted. In OL mode a
-                    ' match posts aff and off for this record id, and a miss posts 0 and 0 in the
+                    ' match posts page and rank for this record id, and a miss posts 0 and 0 in the
                     ' Y_ fields.
-                    If OSBAD = 1 Then
-                        If searchYahoo = True Then
-                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off
-                            Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off)
+                    If advertisement = 1 Then
+                        If found = True Then
+                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank
+                            Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                         End If
                     Else
-                        If searchYahoo = True Then
+                        If found = True Then
                             T1 = Me.ParentForm
-                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off
-                            Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & aff & "  排名:" & off)
+                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank
+                            Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&Y_NPage=" & aff & "&Y_NSort=" & off)
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&Y_NPage=" & page & "&Y_NSort=" & rank)
                         Else
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&Y_NPage=0&Y_NSort=0")
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&Y_NPage=0&Y_NSort=0")
                         End If
                     End If
                 End If
             End If
             PBar.Value = PBar.Value + 1
             '搜尋台灣Google!!
-            If searchgoogleFlag = "yes" Then
-                Lst.Items.Add("搜尋台灣Google" & key2 & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣Google" & key2 & " " & urlname & " " & url
-                Dim OSBAD As String
-                ' OSBAD is read again from the registry for each engine, so a change made during
-                ' the run takes effect at the next engine.
-                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+            If searchgoogle = "yes" Then
+                Lst.Items.Add("搜尋台灣Google" & keyword & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣Google" & keyword & " " & urlname & " " & url
+                Dim advertisement As String
+                ' advertisement is read again from the registry for each engine, so a change made
+                ' during the run takes effect at the next engine.
+                advertisement = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
                 '清除瀏覽器所有TabPage!!
                 TabControl2.Controls.RemoveByKey("Internet Exploner")
                 TabControl2.Controls.RemoveByKey("Xpage")
 
-                ' used still holds the count read at the start of the record; only TextBox1 was
+                ' extraTabs still holds the count read at the start of the record; only TextBox1 was
                 ' reset. So this cleanup loop runs again in each later engine branch that contains
                 ' it for the same record.
-                If used > 1 Then
-                    For bypage = 1 To used
+                If extraTabs > 1 Then
+                    For n = 1 To extraTabs
                         TabControl2.Controls.RemoveByKey("Internet Exploner")
                         TabControl2.Controls.RemoveByKey("Xpage")
                     Next
                     TextBox1.Text = "0"
                 End If
 
-                ' Google receives both key2 and key3. As with Yahoo, it runs only when this first
-                ' call returns 0, and when OSBAD is not 1 the call is repeated and its return
-                ' ignored.
-                If GoSearch_Google(key2, key3) = 0 Then
-                    searchYahoo = False
-                    If searchYahoo = False Then
+                ' Google receives both keyword and keyword2. As with Yahoo, it runs only when this
+                ' first call returns 0, and when advertisement is not 1 the call is repeated and its
+                ' return ignored.
+                If GoSearch_Google(keyword, keyword2) = 0 Then
+                    found = False
+                    If found = False Then
 
-                        If OSBAD = 1 Then
+                        If advertisement = 1 Then
                         Else
-                            GoSearch_Google(key2, key3)
+                            GoSearch_Google(keyword, keyword2)
                         End If
 
 
-                        aff = 1
-                        off = 0
-                        Do While searchYahoo = False And RunFlg = True
+                        page = 1
+                        rank = 0
+                        Do While found = False And RunFlg = True
                             Delay(2)
-                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            waitStart = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(waitStart), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -383,28 +382,28 @@ Partial Public Class FrmMain2
                                 gpage = 10
                             End If
                             ' Example: hits nowhere on pages 1 and 2, then position 4 on page 3,
-                            ' give off = 10 + 10 + 4 = 24 with aff 3.
+                            ' give rank = 10 + 10 + 4 = 24 with page 3.
                             If cnt > 0 Then
-                                searchYahoo = True
-                                off = off + cnt
+                                found = True
+                                rank = rank + cnt
                             End If
-                            searchGoogle = False
-                            If searchYahoo = False Then
-                                off = off + 10
+                            nextClicked = False
+                            If found = False Then
+                                rank = rank + 10
 
-                                If aff < CDbl(gpage) Then
+                                If page < CDbl(gpage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         ' The first anchor whose outer text contains the next-page
-                                        ' label is used, and aff is raised before the click.
+                                        ' label is used, and page is raised before the click.
                                         If InStr(elem.OuterText, "下一頁") > 0 Then
-                                            aff = aff + 1
-                                            searchGoogle = True
+                                            page = page + 1
+                                            nextClicked = True
                                             elem.InvokeMember("click")
                                             Application.DoEvents()
                                             Exit For
                                         End If
                                     Next
-                                    If searchGoogle = False Then
+                                    If nextClicked = False Then
                                         T1 = Me.ParentForm
                                         T1.ToolStripStatusLabel1.Text = "台灣Google 沒有搜尋到相關資"
                                         Lst.Items.Add("台灣Google 沒有搜尋到相關資料")
@@ -423,34 +422,34 @@ Partial Public Class FrmMain2
                     End If
 
 
-                    ' With OSBAD 1 a Google result is neither shown nor posted. Otherwise found
-                    ' values or zeros are posted in the G_ fields.
-                    If OSBAD = 1 Then
-                        If searchYahoo = True Then
+                    ' With advertisement 1 a Google result is neither shown nor posted. Otherwise
+                    ' found values or zeros are posted in the G_ fields.
+                    If advertisement = 1 Then
+                        If found = True Then
                             GC.Collect()
                         End If
                     Else
-                        If searchYahoo = True Then
+                        If found = True Then
                             T1 = Me.ParentForm
-                            T1.ToolStripStatusLabel1.Text = "Google 最新頁次:" & aff & "  排名:" & off
-                            Lst.Items.Add("Google 最新頁次:" & aff & "  排名:" & off)
+                            T1.ToolStripStatusLabel1.Text = "Google 最新頁次:" & page & "  排名:" & rank
+                            Lst.Items.Add("Google 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&G_NPage=" & aff & "&G_NSort=" & off)
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&G_NPage=" & page & "&G_NSort=" & rank)
                         Else
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&G_NPage=0&G_NSort=0")
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&G_NPage=0&G_NSort=0")
 
                         End If
                     End If
                 End If
             End If
             '搜尋台灣MSN!!
-            If Xsearchmsn = "yes" Then
-                Lst.Items.Add("搜尋台灣MSN" & key2 & " " & urlname & " " & url)
-                Dim OSBAD As String
-                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣MSN" & key2 & " " & urlname & " " & url
-                If used > 1 Then
-                    For bypage = 1 To used
+            If searchmsn = "yes" Then
+                Lst.Items.Add("搜尋台灣MSN" & keyword & " " & urlname & " " & url)
+                Dim advertisement As String
+                advertisement = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣MSN" & keyword & " " & urlname & " " & url
+                If extraTabs > 1 Then
+                    For n = 1 To extraTabs
                         TabControl2.Controls.RemoveByKey("Internet Exploner")
                         TabControl2.Controls.RemoveByKey("Xpage")
                     Next
@@ -458,19 +457,19 @@ Partial Public Class FrmMain2
                 End If
                 TabControl2.Controls.RemoveByKey("Internet Exploner")
                 TabControl2.Controls.RemoveByKey("Xpage")
-                ' MSN's first call is always repeated before paging, without the OSBAD check that
-                ' the Yahoo and Google branches make.
-                If GoSearch_msn(key2) = 0 Then
-                    searchYahoo = False
-                    If searchYahoo = False Then
-                        GoSearch_msn(key2)
-                        aff = 1
-                        off = 0
-                        Do While searchYahoo = False And RunFlg = True
+                ' MSN's first call is always repeated before paging, without the advertisement check
+                ' that the Yahoo and Google branches make.
+                If GoSearch_msn(keyword) = 0 Then
+                    found = False
+                    If found = False Then
+                        GoSearch_msn(keyword)
+                        page = 1
+                        rank = 0
+                        Do While found = False And RunFlg = True
                             Delay(2)
-                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            waitStart = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(waitStart), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -478,34 +477,34 @@ Partial Public Class FrmMain2
                             Loop
                             Delay(2)
                             ' SearchURL_msn scans all anchors just as Google's does, and the
-                            ' position it returns is added to off the same way.
+                            ' position it returns is added to rank the same way.
                             cnt = SearchURL_msn(web.Document.GetElementsByTagName("a"), Replace(url.Trim, "http://", ""))
                             If cnt > 0 Then
-                                searchYahoo = True
-                                off = off + cnt
+                                found = True
+                                rank = rank + cnt
                             End If
-                            searchGoogle = False
-                            If searchYahoo = False Then
-                                off = off + 10
+                            nextClicked = False
+                            If found = False Then
+                                rank = rank + 10
 
                                 ' The page cap comes from mpage, 10 when empty, and CDbl raises an
                                 ' error into ErrorHandler if it cannot convert the text.
                                 If mpage = "" Then
                                     mpage = 10
                                 End If
-                                If aff < CDbl(mpage) Then
+                                If page < CDbl(mpage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         ' Unlike the other engines, MSN matches the next-page link
                                         ' on InnerText instead of OuterText.
                                         If InStr(elem.InnerText, "下一頁") > 0 Then
-                                            aff = aff + 1
-                                            searchGoogle = True
+                                            page = page + 1
+                                            nextClicked = True
                                             elem.InvokeMember("click")
                                             Application.DoEvents()
                                             Exit For
                                         End If
                                     Next
-                                    If searchGoogle = False Then
+                                    If nextClicked = False Then
                                         Lst.Items.Add("MSN 沒有搜尋到相關資料")
                                         GC.Collect()
                                         Exit Do
@@ -518,16 +517,17 @@ Partial Public Class FrmMain2
                             End If
                         Loop
                     End If
-                    ' MSN results are shown and posted only when OSBAD is not 1, with found values
-                    ' or zeros in the M_ fields. With OSBAD 1 nothing is shown or posted.
-                    If OSBAD = 1 Then
+                    ' MSN results are shown and posted only when advertisement is not 1, with found
+                    ' values or zeros in the M_ fields. With advertisement 1 nothing is shown or
+                    ' posted.
+                    If advertisement = 1 Then
                     Else
-                        If searchYahoo = True Then
-                            Lst.Items.Add("MSN 最新頁次:" & aff & "  排名:" & off)
+                        If found = True Then
+                            Lst.Items.Add("MSN 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&M_NPage=" & aff & "&M_NSort=" & off)
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&M_NPage=" & page & "&M_NSort=" & rank)
                         Else
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&M_NPage=0&M_NSort=0")
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&M_NPage=0&M_NSort=0")
                         End If
                     End If
                 End If
@@ -536,31 +536,31 @@ Partial Public Class FrmMain2
             End If
             '搜尋台灣百度!!
             If searchbaidu = "yes" Then
-                Lst.Items.Add("搜尋台灣百度" & key2 & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣百度" & key2 & " " & urlname & " " & url
+                Lst.Items.Add("搜尋台灣百度" & keyword & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋台灣百度" & keyword & " " & urlname & " " & url
                 '清除瀏覽器所有TabPage!!
                 TabControl2.Controls.RemoveByKey("Internet Exploner")
                 TabControl2.Controls.RemoveByKey("Xpage")
-                If used > 1 Then
-                    For bypage = 1 To used
+                If extraTabs > 1 Then
+                    For n = 1 To extraTabs
                         TabControl2.Controls.RemoveByKey("Internet Exploner")
                         TabControl2.Controls.RemoveByKey("Xpage")
                     Next
                     TextBox1.Text = "0"
                 End If
-                ' Baidu never reads OSBAD, so whenever its first call returns 0 a result is always
-                ' posted. Its first call is repeated before paging, as MSN's is.
-                If GoSearch_baidu(key2) = 0 Then
-                    searchYahoo = False
-                    If searchYahoo = False Then
-                        GoSearch_baidu(key2)
-                        aff = 1
-                        off = 0
-                        Do While searchYahoo = False And RunFlg = True
+                ' Baidu never reads advertisement, so whenever its first call returns 0 a result is
+                ' always posted. Its first call is repeated before paging, as MSN's is.
+                If GoSearch_baidu(keyword) = 0 Then
+                    found = False
+                    If found = False Then
+                        GoSearch_baidu(keyword)
+                        page = 1
+                        rank = 0
+                        Do While found = False And RunFlg = True
                             Delay(2)
-                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            waitStart = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(waitStart), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
@@ -568,32 +568,32 @@ Partial Public Class FrmMain2
                             Loop
                             Delay(2)
                             ' SearchURL_baidu scans all anchors for the stripped URL; a miss adds
-                            ' 10 to off and a hit adds its position.
+                            ' 10 to rank and a hit adds its position.
                             cnt = SearchURL_baidu(web.Document.GetElementsByTagName("a"), Replace(url.Trim, "http://", ""))
                             If cnt > 0 Then
-                                searchYahoo = True
-                                off = off + cnt
+                                found = True
+                                rank = rank + cnt
                             End If
-                            searchGoogle = False
-                            If searchYahoo = False Then
-                                off = off + 10
+                            nextClicked = False
+                            If found = False Then
+                                rank = rank + 10
 
                                 ' The Baidu page cap comes from bpage, 10 when empty, converted
                                 ' with CDbl on every pass.
                                 If bpage = "" Then
                                     bpage = 10
                                 End If
-                                If aff < CDbl(bpage) Then
+                                If page < CDbl(bpage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         If InStr(elem.OuterText, "下一頁") > 0 Then
-                                            aff = aff + 1
-                                            searchGoogle = True
+                                            page = page + 1
+                                            nextClicked = True
                                             elem.InvokeMember("click")
                                             Application.DoEvents()
                                             Exit For
                                         End If
                                     Next
-                                    If searchGoogle = False Then
+                                    If nextClicked = False Then
                                         Lst.Items.Add("台灣百度沒有搜尋到相關資料")
                                         GC.Collect()
                                         Exit Do
@@ -607,88 +607,88 @@ Partial Public Class FrmMain2
                             End If
                         Loop
                     End If
-                    ' On a match 4 is subtracted from off before reporting, so a miss on page 1
+                    ' On a match 4 is subtracted from rank before reporting, so a miss on page 1
                     ' and a hit at position 7 on page 2 give 10 + 7 - 4 = 13. A miss posts zeros
                     ' in the B_ fields.
-                    If searchYahoo = True Then
-                        off = off - 4
-                        Lst.Items.Add("台灣百度" & "最新頁次:" & aff & "  排名:" & off)
+                    If found = True Then
+                        rank = rank - 4
+                        Lst.Items.Add("台灣百度" & "最新頁次:" & page & "  排名:" & rank)
                         GC.Collect()
-                        GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&B_NPage=" & aff & "&B_NSort=" & off)
+                        GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&B_NPage=" & page & "&B_NSort=" & rank)
                     Else
-                        GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&B_NPage=0&B_NSort=0")
+                        GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&B_NPage=0&B_NSort=0")
                     End If
                 End If
             End If
             '搜尋香港Yahoo!!
             If searchhkyahoo = "yes" Then
-                Lst.Items.Add("搜尋香港Yahoo" & key2 & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋香港Yahoo" & key2 & " " & urlname & " " & url
+                Lst.Items.Add("搜尋香港Yahoo" & keyword & " " & urlname & " " & url)
+                T1.ToolStripStatusLabel1.Text = "搜尋香港Yahoo" & keyword & " " & urlname & " " & url
 
-                Dim OSBAD As String
-                OSBAD = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
+                Dim advertisement As String
+                advertisement = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
                 '清除瀏覽器所有TabPage!!
                 TabControl2.Controls.RemoveByKey("Internet Exploner")
                 TabControl2.Controls.RemoveByKey("Xpage")
                 Application.DoEvents()
-                ' Hong Kong Yahoo follows the same steps as Taiwan Yahoo, including the OSBAD
-                ' layout choice, using GoSearch_HKYahoo and SearchURL_HKYahoo. Its
+                ' Hong Kong Yahoo follows the same steps as Taiwan Yahoo, including the
+                ' advertisement layout choice, using GoSearch_HKYahoo and SearchURL_HKYahoo. Its
                 ' SearchURL_HKYahoo call takes no record id.
-                If GoSearch_HKYahoo(key2.Trim) = 0 Then
-                    searchYahoo = False
-                    If searchYahoo = False Then
-                        If OSBAD = 1 Then
+                If GoSearch_HKYahoo(keyword.Trim) = 0 Then
+                    found = False
+                    If found = False Then
+                        If advertisement = 1 Then
                         Else
-                            cnt = GoSearch_HKYahoo(key2.Trim)
+                            cnt = GoSearch_HKYahoo(keyword.Trim)
                         End If
 
-                        aff = 1
-                        off = 0
-                        Do While searchYahoo = False And RunFlg = True
+                        page = 1
+                        rank = 0
+                        Do While found = False And RunFlg = True
                             Delay(2)
-                            osbnow = Format(Now, "yyyy/MM/dd HH:mm:ss")
+                            waitStart = Format(Now, "yyyy/MM/dd HH:mm:ss")
                             Do While web.ReadyState <> WebBrowserReadyState.Complete
-                                If DateDiff(DateInterval.Second, CDate(osbnow), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
+                                If DateDiff(DateInterval.Second, CDate(waitStart), CDate(Format(Now, "yyyy/MM/dd HH:mm:ss"))) < 20 Then
                                     Application.DoEvents()
                                     Continue Do
                                 End If
                                 GoTo ErrorHandler
                             Loop
                             Delay(2)
-                            searchGoogle = False
-                            Dim divoll As String
-                            If OSBAD = 1 Then
-                                divoll = "div"
+                            nextClicked = False
+                            Dim listTag As String
+                            If advertisement = 1 Then
+                                listTag = "div"
                             Else
-                                divoll = "OL"
+                                listTag = "OL"
                             End If
-                            For Each elem As HtmlElement In web.Document.GetElementsByTagName(divoll)
-                                If OSBAD = 1 Then
+                            For Each elem As HtmlElement In web.Document.GetElementsByTagName(listTag)
+                                If advertisement = 1 Then
                                     If elem.Id = "main" Then
-                                        ' As in the Taiwan branch, main adds 10 to off on a miss,
+                                        ' As in the Taiwan branch, main adds 10 to rank on a miss,
                                         ' and main or east adds its returned position on a hit.
                                         cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
                                         If cnt <= 0 Then
-                                            off = off + 10
+                                            rank = rank + 10
                                         Else
-                                            searchYahoo = True
-                                            off = off + cnt
+                                            found = True
+                                            rank = rank + cnt
                                         End If
                                     End If
                                     If elem.Id = "east" Then
                                         cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
                                         If cnt > 0 Then
-                                            searchYahoo = True
-                                            off = off + cnt
+                                            found = True
+                                            rank = rank + cnt
                                         End If
                                     End If
                                 Else
                                     cnt = SearchURL_HKYahoo(elem, Replace(url.Trim, "http://", ""), urlname)
                                     If cnt <= 0 Then
-                                        off = off + 10
+                                        rank = rank + 10
                                     Else
-                                        searchYahoo = True
-                                        off = off + cnt
+                                        found = True
+                                        rank = rank + cnt
                                     End If
                                     Exit For
                                 End If
@@ -700,16 +700,16 @@ Partial Public Class FrmMain2
                             End If
                             '找第X頁數!!!!
 
-                            If searchYahoo = False Then
-                                If aff < CDbl(hkypage) Then
+                            If found = False Then
+                                If page < CDbl(hkypage) Then
                                     For Each elem As HtmlElement In web.Document.GetElementsByTagName("a")
                                         ' The next-page link is matched on the same two label
                                         ' forms as the Taiwan branch, and any anchor nested in it
                                         ' is clicked as well.
                                         If InStr(elem.OuterText, "下一頁 &gt;") > 0 Or InStr(elem.OuterText, "下一頁 >") > 0 Then
                                             elem.InvokeMember("click")
-                                            aff = aff + 1
-                                            searchGoogle = True
+                                            page = page + 1
+                                            nextClicked = True
                                             For Each elem1 As HtmlElement In elem.GetElementsByTagName("a")
                                                 elem1.InvokeMember("click")
                                                 Exit For
@@ -718,7 +718,7 @@ Partial Public Class FrmMain2
                                             Exit For
                                         End If
                                     Next
-                                    If searchGoogle = False Then
+                                    If nextClicked = False Then
                                         T1 = Me.ParentForm
                                         T1.ToolStripStatusLabel1.Text = "香港Yahoo 沒有搜尋到相關資料"
                                         Lst.Items.Add("香港Yahoo 沒有搜尋到相關資料" & " 1")
@@ -736,23 +736,23 @@ Partial Public Class FrmMain2
                             End If
                         Loop
                     End If
-                    If OSBAD = 1 Then
-                        If searchYahoo = True Then
-                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & aff & "  排名:" & off
-                            Lst.Items.Add("香港Yahoo 最新頁次:" & aff & "  排名:" & off)
+                    If advertisement = 1 Then
+                        If found = True Then
+                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & page & "  排名:" & rank
+                            Lst.Items.Add("香港Yahoo 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                         End If
                     Else
-                        ' In OL mode a match posts aff and off in the HKY_ fields and a miss posts
+                        ' In OL mode a match posts page and rank in the HKY_ fields and a miss posts
                         ' zeros. In div mode a found rank is only shown.
-                        If searchYahoo = True Then
+                        If found = True Then
                             T1 = Me.ParentForm
-                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & aff & "  排名:" & off
-                            Lst.Items.Add("香港Yahoo 最新頁次:" & aff & "  排名:" & off)
+                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & page & "  排名:" & rank
+                            Lst.Items.Add("香港Yahoo 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&HKY_NPage=" & aff & "&HKY_NSort=" & off)
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&HKY_NPage=" & page & "&HKY_NSort=" & rank)
                         Else
-                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & key1 & "&HKY_NPage=0&HKY_NSort=0")
+                            GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&HKY_NPage=0&HKY_NSort=0")
                         End If
                     End If
                 End If
