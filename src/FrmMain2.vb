@@ -16,11 +16,11 @@ Partial Public Class FrmMain2
     ''' Application.DoEvents, so clicks and timers can run in the middle of a search.
     ''' </summary>
     Private Sub cmdRun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRun.Click
-        ' Loads a starting page in the shared web control before anything else. T1 holds the
-        ' parent form and is reassigned to it throughout so its status label can show progress.
+        ' Loads a starting page in the shared web control before anything else. MainWindow holds
+        ' the parent form and is reassigned to it throughout so its status label can show progress.
         web.Navigate("http://tw.yahoo.com/")
-        T1 = Me.ParentForm
-        T1.Timer9.Enabled = True
+        MainWindow = Me.ParentForm
+        MainWindow.Timer9.Enabled = True
         ' Hides the WebBrowser's script error dialogs, which would otherwise halt the run until
         ' someone clicks them.
         web.ScriptErrorsSuppressed = True
@@ -30,7 +30,7 @@ Partial Public Class FrmMain2
         Dim autolink As String = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "autolink", Nothing))
         If autolink = "1" Then
             '先自動連線!!
-            Call Dial2(LinkName.Text, ID.Text, PWD.Text.Trim)
+            Call Dial(LinkName.Text, ID.Text, PWD.Text.Trim)
             Delay(3)
         End If
 
@@ -152,18 +152,18 @@ Partial Public Class FrmMain2
             TabControl2.Controls.Remove(web)
             TabControl2.TabPages.Insert(0, TabPage3)
             TabPage3.Controls.Add(web)
-            T1 = Me.ParentForm
+            MainWindow = Me.ParentForm
             ' Selecting the last item both before and after adding keeps the list scrolled to the
             ' line just written.
             Lst.SelectedIndex = Lst.Items.Count - 1
             Lst.Items.Add(keyword & " " & urlname & " " & url)
-            T1.ToolStripStatusLabel1.Text = keyword & " " & urlname & " " & url
+            MainWindow.ToolStripStatusLabel1.Text = keyword & " " & urlname & " " & url
             Lst.SelectedIndex = Lst.Items.Count - 1
 
             '搜尋台灣Yahoo!!
             If searchyahoo = "yes" Then
                 Lst.Items.Add("搜尋台灣Yahoo" & keyword & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣Yahoo" & keyword & " " & urlname & " " & url
+                MainWindow.ToolStripStatusLabel1.Text = "搜尋台灣Yahoo" & keyword & " " & urlname & " " & url
 
                 Dim advertisement As String
                 ' The Advertisement registry value picks the Yahoo page layout. When it is 1,
@@ -284,15 +284,15 @@ Partial Public Class FrmMain2
                                     ' data" line. In OL mode a zero page and zero rank are then
                                     ' posted.
                                     If nextClicked = False Then
-                                        T1 = Me.ParentForm
-                                        T1.ToolStripStatusLabel1.Text = "台灣Yahoo 沒有搜尋到相關資料"
+                                        MainWindow = Me.ParentForm
+                                        MainWindow.ToolStripStatusLabel1.Text = "台灣Yahoo 沒有搜尋到相關資料"
                                         Lst.Items.Add("台灣Yahoo 沒有搜尋到相關資料" & " 1")
                                         GC.Collect()
                                         Exit Do
                                     End If
                                 Else
-                                    T1 = Me.ParentForm
-                                    T1.ToolStripStatusLabel1.Text = "台灣Yahoo 頁數範圍內找不到資料!!"
+                                    MainWindow = Me.ParentForm
+                                    MainWindow.ToolStripStatusLabel1.Text = "台灣Yahoo 頁數範圍內找不到資料!!"
                                     Lst.Items.Add("台灣Yahoo 頁數範圍內找不到資料!! ")
                                     GC.Collect()
                                     Exit Do
@@ -306,14 +306,14 @@ Partial Public Class FrmMain2
                     ' Y_ fields.
                     If advertisement = 1 Then
                         If found = True Then
-                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank
+                            MainWindow.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank
                             Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                         End If
                     Else
                         If found = True Then
-                            T1 = Me.ParentForm
-                            T1.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank
+                            MainWindow = Me.ParentForm
+                            MainWindow.ToolStripStatusLabel1.Text = "台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank
                             Lst.Items.Add("台灣Yahoo" & " 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                             GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&Y_NPage=" & page & "&Y_NSort=" & rank)
@@ -327,7 +327,7 @@ Partial Public Class FrmMain2
             '搜尋台灣Google!!
             If searchgoogle = "yes" Then
                 Lst.Items.Add("搜尋台灣Google" & keyword & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣Google" & keyword & " " & urlname & " " & url
+                MainWindow.ToolStripStatusLabel1.Text = "搜尋台灣Google" & keyword & " " & urlname & " " & url
                 Dim advertisement As String
                 ' advertisement is read again from the registry for each engine, so a change made
                 ' during the run takes effect at the next engine.
@@ -404,15 +404,15 @@ Partial Public Class FrmMain2
                                         End If
                                     Next
                                     If nextClicked = False Then
-                                        T1 = Me.ParentForm
-                                        T1.ToolStripStatusLabel1.Text = "台灣Google 沒有搜尋到相關資"
+                                        MainWindow = Me.ParentForm
+                                        MainWindow.ToolStripStatusLabel1.Text = "台灣Google 沒有搜尋到相關資"
                                         Lst.Items.Add("台灣Google 沒有搜尋到相關資料")
                                         GC.Collect()
                                         Exit Do
                                     End If
                                 Else
-                                    T1 = Me.ParentForm
-                                    T1.ToolStripStatusLabel1.Text = "台灣Google 頁數範圍內找不到資料!!"
+                                    MainWindow = Me.ParentForm
+                                    MainWindow.ToolStripStatusLabel1.Text = "台灣Google 頁數範圍內找不到資料!!"
                                     Lst.Items.Add("台灣Google 頁數範圍內找不到資料!!")
                                     GC.Collect()
                                     Exit Do
@@ -430,8 +430,8 @@ Partial Public Class FrmMain2
                         End If
                     Else
                         If found = True Then
-                            T1 = Me.ParentForm
-                            T1.ToolStripStatusLabel1.Text = "Google 最新頁次:" & page & "  排名:" & rank
+                            MainWindow = Me.ParentForm
+                            MainWindow.ToolStripStatusLabel1.Text = "Google 最新頁次:" & page & "  排名:" & rank
                             Lst.Items.Add("Google 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                             GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&G_NPage=" & page & "&G_NSort=" & rank)
@@ -447,7 +447,7 @@ Partial Public Class FrmMain2
                 Lst.Items.Add("搜尋台灣MSN" & keyword & " " & urlname & " " & url)
                 Dim advertisement As String
                 advertisement = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣MSN" & keyword & " " & urlname & " " & url
+                MainWindow.ToolStripStatusLabel1.Text = "搜尋台灣MSN" & keyword & " " & urlname & " " & url
                 If extraTabs > 1 Then
                     For n = 1 To extraTabs
                         TabControl2.Controls.RemoveByKey("Internet Exploner")
@@ -537,7 +537,7 @@ Partial Public Class FrmMain2
             '搜尋台灣百度!!
             If searchbaidu = "yes" Then
                 Lst.Items.Add("搜尋台灣百度" & keyword & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋台灣百度" & keyword & " " & urlname & " " & url
+                MainWindow.ToolStripStatusLabel1.Text = "搜尋台灣百度" & keyword & " " & urlname & " " & url
                 '清除瀏覽器所有TabPage!!
                 TabControl2.Controls.RemoveByKey("Internet Exploner")
                 TabControl2.Controls.RemoveByKey("Xpage")
@@ -623,7 +623,7 @@ Partial Public Class FrmMain2
             '搜尋香港Yahoo!!
             If searchhkyahoo = "yes" Then
                 Lst.Items.Add("搜尋香港Yahoo" & keyword & " " & urlname & " " & url)
-                T1.ToolStripStatusLabel1.Text = "搜尋香港Yahoo" & keyword & " " & urlname & " " & url
+                MainWindow.ToolStripStatusLabel1.Text = "搜尋香港Yahoo" & keyword & " " & urlname & " " & url
 
                 Dim advertisement As String
                 advertisement = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "Advertisement", Nothing))
@@ -719,15 +719,15 @@ Partial Public Class FrmMain2
                                         End If
                                     Next
                                     If nextClicked = False Then
-                                        T1 = Me.ParentForm
-                                        T1.ToolStripStatusLabel1.Text = "香港Yahoo 沒有搜尋到相關資料"
+                                        MainWindow = Me.ParentForm
+                                        MainWindow.ToolStripStatusLabel1.Text = "香港Yahoo 沒有搜尋到相關資料"
                                         Lst.Items.Add("香港Yahoo 沒有搜尋到相關資料" & " 1")
                                         GC.Collect()
                                         Exit Do
                                     End If
                                 Else
-                                    T1 = Me.ParentForm
-                                    T1.ToolStripStatusLabel1.Text = "香港Yahoo 頁數範圍內找不到資料!!"
+                                    MainWindow = Me.ParentForm
+                                    MainWindow.ToolStripStatusLabel1.Text = "香港Yahoo 頁數範圍內找不到資料!!"
                                     Lst.Items.Add("香港Yahoo 頁數範圍內找不到資料!! ")
                                     GC.Collect()
                                     Exit Do
@@ -738,7 +738,7 @@ Partial Public Class FrmMain2
                     End If
                     If advertisement = 1 Then
                         If found = True Then
-                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & page & "  排名:" & rank
+                            MainWindow.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & page & "  排名:" & rank
                             Lst.Items.Add("香港Yahoo 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                         End If
@@ -746,8 +746,8 @@ Partial Public Class FrmMain2
                         ' In OL mode a match posts page and rank in the HKY_ fields and a miss posts
                         ' zeros. In div mode a found rank is only shown.
                         If found = True Then
-                            T1 = Me.ParentForm
-                            T1.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & page & "  排名:" & rank
+                            MainWindow = Me.ParentForm
+                            MainWindow.ToolStripStatusLabel1.Text = "香港Yahoo 最新頁次:" & page & "  排名:" & rank
                             Lst.Items.Add("香港Yahoo 最新頁次:" & page & "  排名:" & rank)
                             GC.Collect()
                             GetHTML("http://rankadmin.example/webadmin/updatakeydata.php?admin=" & webadminpar & "&id=" & recordId & "&HKY_NPage=" & page & "&HKY_NSort=" & rank)
@@ -761,8 +761,8 @@ Partial Public Class FrmMain2
 
         ' Reached only when every record has been processed without a runtime error or page-load
         ' timeout.
-        T1 = Me.ParentForm
-        T1.ToolStripStatusLabel1.Text = "有關鍵字已經全部搜尋完成!!"
+        MainWindow = Me.ParentForm
+        MainWindow.ToolStripStatusLabel1.Text = "有關鍵字已經全部搜尋完成!!"
         Lst.Items.Add("有關鍵字已經全部搜尋完成!!")
         GC.Collect()
         Lst.SelectedIndex = Lst.Items.Count - 1
@@ -776,7 +776,7 @@ ErrorHandler:
         targetString1 = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software", "CHECKS", Nothing))
 
         '執行結束後自動斷線!!
-        Call Dial(LinkName.Text, ID.Text, PWD.Text.Trim)
+        Call HangUp(LinkName.Text, ID.Text, PWD.Text.Trim)
         Application.DoEvents()
         cn.Close()
 

@@ -1,6 +1,6 @@
 Module Module1
     ' The main window, which FrmMain2 shows its progress on.
-    Public T1 As FrmMain
+    Public MainWindow As FrmMain
     ' Cleared by Stop: the engine that is paging stops after the page in hand.
     Public RunFlg As Boolean
     Public SysDb As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=searchTOP.mdb"
@@ -25,12 +25,12 @@ Module Module1
     End Sub
 
     ' Dials the connection.
-    Public Sub Dial2(ByVal name As String, ByVal id As String, ByVal pwd As String)
+    Public Sub Dial(ByVal name As String, ByVal id As String, ByVal pwd As String)
         DoCmd("rasdial " & name & " " & id & " " & pwd)
     End Sub
 
     ' Hangs the connection up.
-    Public Sub Dial(ByVal name As String, ByVal id As String, ByVal pwd As String)
+    Public Sub HangUp(ByVal name As String, ByVal id As String, ByVal pwd As String)
         DoCmd("rasdial " & name & " /disconnect")
     End Sub
 
