@@ -62,7 +62,7 @@ Partial Public Class FrmMain2
         ' The list is read from the html control's text after the Delay(3) pause. The text is cut
         ' at every "@" into one record per keyword, each carrying its fields as tags such as
         ' <id>...</id> and <key>...</key>.
-        Dim targetString1 As String = CStr(html.Text)
+        Dim targetString1 As String = html.Text
         Dim records() As String
         records = targetString1.Split("@")
         PBar.Maximum = records.Length * 2
@@ -91,7 +91,6 @@ Partial Public Class FrmMain2
 
         ' Every paging loop below also requires RunFlg to be True. If it is cleared elsewhere, the
         ' current engine stops paging once the page in progress has been handled.
-        RunFlg = True
         RunFlg = True
         Dim cn As New OleDbConnection(SysDb)
         Dim page As Integer
@@ -123,7 +122,6 @@ Partial Public Class FrmMain2
             hkypage = strSplitStartEnd(record, "<HKYpage>", "</HKYpage>", False, -1)
 
             RunFlg = True
-            RunFlg = True
             ' From here any runtime error jumps to ErrorHandler. That ends the whole run, skipping
             ' the remaining engines and keywords, and still hangs up.
             On Error GoTo ErrorHandler
@@ -131,8 +129,6 @@ Partial Public Class FrmMain2
             ' branch.
             PBar.Value = PBar.Value + 1
             Furl.Text = keyword
-            Dim tabcol As New TabPage
-            Dim tb As New WebBrowser
             ' TextBox1 holds a count of extra browser tabs; text CInt cannot convert raises an
             ' error that lands in ErrorHandler. RemoveByKey removes only the first control with
             ' that name per call, so the loop repeats it count times before resetting the count to
